@@ -75,6 +75,8 @@ Partial Public Class Form1
         Data.Visible = False
         PictureContainer.Visible = True
         PictureContainer.SizeMode = PictureBoxSizeMode.StretchImage
+        ' The chart it replaces is disposed, so its graphics handles are freed at once.
+        If Not (PictureContainer.Image Is Nothing) Then PictureContainer.Image.Dispose()
         PictureContainer.Image = bitImage
         Title.Text = "Sales Report for " + theYear.ToString()
         UpdateStatus("Done")
@@ -107,10 +109,12 @@ Partial Public Class Form1
                 _XmlReader.ReadBinHex(binContents, 0, imageLength)
                 Dim memStream As New MemoryStream
                 memStream.Write(binContents, 0, binContents.Length)
+                ' Back to the start, where the bitmap begins reading.
+                memStream.Position = 0
 
                 ' Create bitmap
                 returnImage = New Bitmap(memStream)
-                memStream.Close()
+                ' memStream stays open: the bitmap reads from it for as long as it lives.
             End If
         End If
         _XmlReader.Close()
